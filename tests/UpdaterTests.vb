@@ -31,7 +31,7 @@ Public Class UpdaterTests
 
     <Fact>
     Public Sub UpdateReplacesFilesEndsRunningProgramsAndOpensTheMainProgram()
-        Dim package = NewFolder()
+        Dim package = Directory.CreateDirectory(Path.Combine(served, "package")).FullName
         File.Copy(Path.Combine(built, "StreamBeats.exe"), Path.Combine(package, "StreamBeats.exe"))
         File.WriteAllText(Path.Combine(package, "notes.txt"), "new")
         Directory.CreateDirectory(Path.Combine(package, "sub"))
@@ -81,5 +81,7 @@ Public Class UpdaterTests
         For Each p In {server, iTunes, mainProgram}
             If Not p.HasExited Then p.Kill()
         Next
+        Directory.Delete(appDir, True)
+        Directory.Delete(served, True)
     End Sub
 End Class
