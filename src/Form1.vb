@@ -52,17 +52,16 @@ Public Class Form1
         Dest.CopyHere(Src.Items, 4 + 12)
     End Sub
     Private Sub Prepare()
-        Try
-
-            Dim processes() As Process = Diagnostics.Process.GetProcesses
-            For Each proc As Process In processes
+        Dim processes() As Process = Diagnostics.Process.GetProcesses
+        For Each proc As Process In processes
+            Try
                 If proc.ProcessName.Equals("iTunes") = True Or proc.ProcessName.Equals("StreamBeats") = True Then
                     proc.Kill()
                 End If
-            Next
-        Catch ex As Exception
+            Catch ex As Exception
 
-        End Try
+            End Try
+        Next
 
     End Sub
     Private Sub OpenStreamBeats()
@@ -80,13 +79,14 @@ Public Class Form1
 
         AddHandler obj.DownloadFileCompleted, AddressOf OnFileDownloadCompleted
 
-        obj.DownloadFileAsync(New Uri("http://downloads.example/streambeats/updates/updates.zip"), (StreamBeats_Path & "\updates.zip"))
+        obj.DownloadFileAsync(New Uri("https://downloads.example/streambeats/updates/updates.zip"), (StreamBeats_Path & "\updates.zip"))
 
 
     End Sub
     ' Handle the download completed event
 
     Private Sub OnFileDownloadCompleted(ByVal sender As Object, ByVal e As AsyncCompletedEventArgs)
+        CType(sender, WebClient).Dispose()
         If e.Cancelled Then
             MsgBox(e.Cancelled)
         ElseIf e.Error IsNot Nothing Then

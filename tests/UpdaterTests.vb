@@ -5,13 +5,15 @@ Imports System.Net.Sockets
 Imports Xunit
 
 ' Runs Updater.exe as a user would, from a copy of its build output that holds an older notes.txt,
-' against the stand-in update server, with an iTunes and a StreamBeats process running.
+' against the stand-in update server, with an iTunes and a StreamBeats process running. The server
+' speaks only TLS, with a certificate for the update server's name that only Mono under HOME trusts.
 Public Class UpdaterTests
     Implements IDisposable
 
     Private ReadOnly built As String = AppDomain.CurrentDomain.BaseDirectory
     Private ReadOnly appDir As String = NewFolder()
     Private ReadOnly served As String = NewFolder()
+    Private ReadOnly home As String = NewFolder()
     Private ReadOnly port As Integer
     Private ReadOnly server, iTunes, mainProgram As Process
 
@@ -23,7 +25,10 @@ Public Class UpdaterTests
         probe.Start()
         port = CType(probe.LocalEndpoint, IPEndPoint).Port
         probe.Stop()
-        server = Start(Path.Combine(built, "UpdateServer.exe") & " " & port & " " & served)
+        Run("openssl", "req -x509 -newkey rsa:2048 -nodes -subj /CN=downloads.example -days 1 -keyout key.pem -out cert.pem")
+        Run("openssl", "pkcs12 -export -in cert.pem -inkey key.pem -out server.pfx -passout pass: -keypbe PBE-SHA1-3DES -certpbe PBE-SHA1-3DES -macalg sha1")
+        Run("cert-sync", "--user cert.pem")
+        server = Start(Path.Combine(built, "UpdateServer.exe") & " " & port & " " & served & " " & Path.Combine(home, "server.pfx"))
         server.StandardOutput.ReadLine()
         iTunes = StartSleeper("iTunes")
         mainProgram = StartSleeper("StreamBeats")
@@ -63,8 +68,15 @@ Public Class UpdaterTests
         Dim info As New ProcessStartInfo("mono", arguments) With {.UseShellExecute = False, .RedirectStandardOutput = True}
         info.EnvironmentVariables("MONO_IOMAP") = "all"
         info.EnvironmentVariables("http_proxy") = "http://127.0.0.1:" & port
+        info.EnvironmentVariables("HOME") = home
         Return Process.Start(info)
     End Function
+
+    Private Sub Run(command As String, arguments As String)
+        Dim info As New ProcessStartInfo(command, arguments) With {.UseShellExecute = False, .WorkingDirectory = home}
+        info.EnvironmentVariables("HOME") = home
+        Process.Start(info).WaitForExit()
+    End Sub
 
     ' A copy of /bin/sleep under the given name, so that the process has that name.
     Private Function StartSleeper(name As String) As Process
@@ -83,5 +95,6 @@ Public Class UpdaterTests
         Next
         Directory.Delete(appDir, True)
         Directory.Delete(served, True)
+        Directory.Delete(home, True)
     End Sub
 End Class
