@@ -75,11 +75,11 @@ Public Class Form1
     Public Sub downloadUpdates()
         Label_message.Text = "Downloading new updates..."
         ProgressBar1.Value = 10
-        Dim obj As New WebClient()
+        Dim client As New WebClient()
 
-        AddHandler obj.DownloadFileCompleted, AddressOf OnFileDownloadCompleted
+        AddHandler client.DownloadFileCompleted, AddressOf OnFileDownloadCompleted
 
-        obj.DownloadFileAsync(New Uri("https://downloads.example/streambeats/updates/updates.zip"), (StreamBeats_Path & "\updates.zip"))
+        client.DownloadFileAsync(New Uri("https://downloads.example/streambeats/updates/updates.zip"), (StreamBeats_Path & "\updates.zip"))
 
 
     End Sub
