@@ -52,8 +52,7 @@ Public Class Form1
         Dest.CopyHere(Src.Items, 4 + 12)
     End Sub
     Private Sub Prepare()
-        Dim processes() As Process = Diagnostics.Process.GetProcesses
-        For Each proc As Process In processes
+        For Each proc As Process In Process.GetProcesses
             Try
                 If proc.ProcessName.Equals("iTunes") = True Or proc.ProcessName.Equals("StreamBeats") = True Then
                     proc.Kill()
